@@ -100,7 +100,7 @@ Module Common
 Exit_Point:
     End Function
 
-    Function ReplaceString(ByRef InputStr As String, ByVal Find, ByVal ReplaceWith) As String
+    Function ReplaceString(ByRef InputStr As String, ByVal Find As Object, ByVal ReplaceWith As Object) As String
         Dim strTempStr As String, ii As Short
         If Not IsArray(Find) Then
             If TypeName(Find) = "String" Then
@@ -292,7 +292,7 @@ ErrorInQuickSort:
         Resume
     End Sub
 
-    Function CompareValues(ByVal Value1, ByVal Value2, ByRef CompareType As String, ByRef CompareMethod As CompareOptions)
+    Function CompareValues(ByVal Value1 As Object, ByVal Value2 As Object, ByRef CompareType As String, ByRef CompareMethod As CompareOptions)
         Dim i, intFieldNo, NoFields, NoFields2 As Integer, FirstTime As Boolean, ThisValue1, ThisValue2
         If IsNumeric(Value1) And IsNumeric(Value2) And CompareMethod = CompareOptions.LongThenString Or CompareMethod = CompareOptions.StringLength Then
             If CompareMethod = CompareOptions.StringLength Then
@@ -599,7 +599,7 @@ FileSearchError:
         ReDim RedimArrayPreserve(NewIndex1, NewIndex2)
         For ii = 0 To IIf(LastIndex1 > NewIndex1, NewIndex1, LastIndex1)
             For jj = 0 To IIf(LastIndex2 > NewIndex2, NewIndex2, LastIndex2)
-                RedimArrayPreserve(ii, jj) = BaseArray(ii, jj)
+                RedimArrayPreserve.SetValue(BaseArray(ii, jj), ii, jj)
             Next
         Next
     End Function
