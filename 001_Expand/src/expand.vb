@@ -221,10 +221,10 @@ Module Expand
                     'if next code begins in column 1 with $ then
                     'this code is an include file
                     If LineRead.IndexOf("$", 1) <> -1 Then
-                        ' When a second "$" follows column 0, only the text between column 1 and
-                        ' that "$" is kept. "$INCLUDE file.inp $ note" becomes "INCLUDE file.inp
-                        ' ".
-                        LineRead = LineRead.Substring(1, LineRead.IndexOf("$", 1) - 1)
+                        ' When a second "$" follows column 0, the line is kept from its first
+                        ' character up to that "$". "$INCLUDE file.inp $ note" becomes "$INCLUDE
+                        ' file.inp ".
+                        LineRead = LineRead.Substring(0, LineRead.IndexOf("$", 1))
                     End If
 
                     'ADD and INCLUDE statements
@@ -287,7 +287,7 @@ Module Expand
                         Dim T As String = ExpandingFile.Substring(ExpandingFile.LastIndexOf(" ") + 1)
                         'Check for old style include file with start number and error code
                         'or new syle with start number and end number
-                        ExpandingFile = ExpandingFile.Substring(1, ExpandingFile.IndexOf(" ") - 1).Trim
+                        ExpandingFile = ExpandingFile.Substring(0, ExpandingFile.IndexOf(" ")).Trim
                         If T.IndexOf(" ") = -1 Then
                             StartNumber = 1
                             ErrorCode = T
