@@ -298,6 +298,7 @@ Partial Public Class tarpDataSet
                         End If
 
                         If CurrForm <> OSearchDesc Then
+                            OSearchDesc = CurrForm
                             ' A timestep marker with no data lines since the previous one (Offset
                             ' still 0) overwrites that previous TimeSteps entry instead of adding
                             ' one.
@@ -306,7 +307,6 @@ Partial Public Class tarpDataSet
                                 TimeSteps(NoTimesteps) = CurrForm
                             ElseIf CurrForm = "Initial" Then
                                 TimeSteps(NoTimesteps) = "Initial"
-                                OSearchDesc = "Initial"
                             Else
                                 TimeSteps(NoTimesteps) = NewTimeStep
                             End If
@@ -881,9 +881,9 @@ Partial Public Class tarpDataSet
                             ' IntBuffer holds their count.
                             VarArray = ParseString(TempStr, ",", IntBuffer, True)
                             ' Need to check VarArray for correct dimension (1 for G[LR], 2-3 for Q[raise)
+                            VarArray(0) = VarArray(0).Substring(1)
                             If VarArray(0).IndexOf(":") <> -1 Then VarArray(0) = VarArray(0).Substring(InStrRev(VarArray(0), ":"))
                             If VarArray(1).IndexOf(":") <> -1 Then VarArray(1) = VarArray(1).Substring(InStrRev(VarArray(1), ":"))
-                            VarArray(0) = VarArray(0).Substring(1)
                             If IntBuffer = 2 Then VarArray(1) = VarArray(1).Substring(0, VarArray(1).Length - 1)
                             If Not IsNumeric(VarArray(0)) Or Not IsNumeric(VarArray(1)) Then Stop
                             ' Only entries whose first number is below the second are kept. A pair
@@ -1268,10 +1268,13 @@ Partial Public Class tarpDataSet
 
                 Case "TMG"
                     ' A line starting -99999 starts a timestep. The time is the text after the
-                    ' first six characters, and Offset restarts at the first node.
+                    ' first six characters, NoNodes is fixed when the second timestep starts, and
+                    ' Offset restarts at the first node.
                     If InputStr Like "-99999*" Then
                         NewTimeStep = InputStr.Substring(6).Trim
+                        TimeSteps(NoTimesteps) = NewTimeStep
                         NoTimesteps = NoTimesteps + 1
+                        If NoTimesteps = 2 Then NoNodes = Offset
                         Offset = 0
                     Else
                         Select Case FilterSSTimesteps
@@ -1287,8 +1290,8 @@ Partial Public Class tarpDataSet
                             Case Else
                                 StrArray = ParseString(InputStr, SearchStr, NoStrings, True)
                         End Select
-                        If NoTimesteps = 2 Then
-                            NodeList(Offset) = StrArray(i).Substring(0, StrArray(i).IndexOf(" ") - 1).Trim
+                        If NoTimesteps = 1 Then
+                            NodeList(Offset) = StrArray(i).Substring(0, StrArray(i).IndexOf(" ")).Trim
                             CSVData(Offset) = StrArray(i).Substring(StrArray(i).IndexOf(" ") + 1).Trim
                             Offset = Offset + 1
                         Else
