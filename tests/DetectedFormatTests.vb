@@ -1,28 +1,6 @@
-Imports ToCSV
-
 ' tarpDataSet.GetCSVData on each format that ToCSV.exe detects, with SourceFormat and
-' SourceParameter set as its Main sets them. Expected is the CSV ToCSV.exe writes, rows joined by
-' "|": the time steps, then "node,values" per node.
+' SourceParameter set as its Main sets them.
 Public Class DetectedFormatTests
-
-    Friend Shared Function Read(ByVal FileName As String, ByVal Format As String, ByVal Parameter As String) As tarpDataSet
-        Dim Data As New tarpDataSet
-        Data.SourceFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", FileName)
-        Data.SourceFormat = Format
-        Data.SourceParameter = Parameter
-        Data.SheetName = "Temp"
-        Data.GetCSVData()
-        Return Data
-    End Function
-
-    Friend Shared Function Rows(ByVal Data As tarpDataSet) As String
-        Dim Result As New List(Of String)
-        Result.Add(String.Join(",", Data.TimeSteps, 0, Data.NoTimesteps))
-        For N As Integer = 0 To Data.NoNodes - 1
-            Result.Add(Data.NodeList(N) & "," & Data.CSVData(N))
-        Next
-        Return String.Join("|", Result)
-    End Function
 
     <Theory>
     <InlineData("S85TR.OUT", "SINDA85", "T", "SS,0.00000,500.000,1000.00|PANEL.1,2.00000E+01,2.10000E+01,2.20000E+01,2.30000E+01|PANEL.2,2.50000E+01,2.60000E+01,2.70000E+01,2.80000E+01|PANEL.10,-1.50000E+01,-1.40000E+01,-1.30000E+01,-1.20000E+01|PANEL.100,3.00000E+01,3.10000E+01,3.20000E+01,3.30000E+01|PANEL.9999,-2.73150E+02,-2.73150E+02,-2.73150E+02,-2.73150E+02|BOX.1,4.00000E+01,4.20000E+01,4.40000E+01,4.60000E+01|BOX.2,4.10000E+01,4.30000E+01,4.50000E+01,4.70000E+01")>
@@ -35,7 +13,7 @@ Public Class DetectedFormatTests
     <InlineData("TAK1.OUT", "TAK", "T", "SS,1.000E+02,2.000E+02|1,2.000E+01,2.100E+01,2.200E+01|2,3.000E+01,3.100E+01,3.200E+01|10,4.000E+01,4.100E+01,4.200E+01|200,5.000E+01,5.100E+01,5.200E+01")>
     <InlineData("TSS1.OUT", "TSS", "Q", "SS,0.0,1000.0,2000.0|10,1.0,1.5,2.5,3.5|20,2.0,4.0,5.0,6.0")>
     Public Sub ReadsNodesTimestepsAndValues(ByVal FileName As String, ByVal Format As String, ByVal Parameter As String, ByVal Expected As String)
-        Assert.Equal(Expected, Rows(Read(FileName, Format, Parameter)))
+        Assert.Equal(Expected, Reading.Rows(Reading.Read(FileName, Format, Parameter)))
     End Sub
 
 End Class

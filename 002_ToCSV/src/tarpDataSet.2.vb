@@ -976,6 +976,7 @@ Partial Public Class tarpDataSet
                             If CurrForm = "TR" Then
                                 OldTimeStep = NewTimeStep
                                 NewTimeStep = InputStr.Substring(InputStr.IndexOf("=") + 1).Trim
+                                If IsNumeric(NewTimeStep) = False Then NewTimeStep = NewTimeStep.Substring(0, NewTimeStep.IndexOf(" "))
                                 Offset = Offset + FirstTimeStepIndex
                                 FirstTimeStepIndex = 0
                             End If
@@ -995,6 +996,7 @@ Partial Public Class tarpDataSet
                     ElseIf InputStr.ToUpper Like "+[A-Z]*" Then
                         OSubName = InputStr.Substring(1)
                         Offset = Offset + FirstTimeStepIndex
+                        FirstTimeStepIndex = 0
                         QEntity = ""
                     ElseIf InputStr Like "TABLE OUTPUT WITH ZENTS*" Then
                         ' ZentsArray gets the quoted list without its first and last characters,
@@ -1080,7 +1082,6 @@ Partial Public Class tarpDataSet
                                 LabelName = ""
                                 LabelValue = ""
                                 PrevStr = ""
-                                NodeLabel = ""
                                 ' When ZENTS starts with L, the scan runs from the right. Header
                                 ' NODE,LABEL,T,QS and row text "PANEL A 20.5 3.1" (node number
                                 ' already removed) give "PANEL A|20.5|3.1".
@@ -1107,7 +1108,7 @@ Partial Public Class tarpDataSet
                                     TempCSVData = InputStr.Substring(0, LabelEnd).Trim & EndLabel
                                 ElseIf BuiltInString Like "*L" Then
                                     StartLabel = ""
-                                    ColIdx = 0
+                                    ColIdx = 1
                                     For i = 0 To InputStr.Length - 1
                                         If InputStr.Substring(i, 1) = " " Then
                                             If StartLabel.Substring(StartLabel.Length - 1, 1) <> "|" Then
@@ -1126,7 +1127,7 @@ Partial Public Class tarpDataSet
                                     TempCSVData = StartLabel & InputStr.Substring(LabelStart).Trim
                                 Else
                                     StartLabel = ""
-                                    ColIdx = 0
+                                    ColIdx = 1
                                     For i = 0 To InputStr.Length - 1
                                         If InputStr.Substring(i, 1) = " " Then
                                             If StartLabel.Substring(StartLabel.Length - 1, 1) <> "|" Then
@@ -1151,7 +1152,6 @@ Partial Public Class tarpDataSet
                                                 ColIdx = ColIdx - 1
                                             End If
                                             If HeaderArray(ColIdx) = "LABEL" Then
-                                                LabelStart = 0
                                                 LabelEnd = i
                                                 Exit For
                                             End If
@@ -1175,6 +1175,48 @@ Partial Public Class tarpDataSet
                                         TempCSVData = TempCSVData & InputStr.Substring(i, 1)
                                     End If
                                 Next
+                            End If
+
+                            ' This bookkeeping runs before the row is stored, so the row that opens
+                            ' a new timestep is stored with the new count and slot.
+                            If NStateFlag Then
+                                If CurrForm <> OSearchDesc Then
+                                    OSearchDesc = CurrForm
+                                    ONLoop = LoopCt
+                                    OldTimeStep = NewTimeStep
+
+                                    'Ok...this is a weak patch for output at times that actually have a numeric time, but actually
+                                    'correspond to the "SS" solution type.  Instead of checking for values below NoTimesteps, this patch
+                                    'checks for lines, and if the line is SS, it will patch it...
+                                    If CurrForm = "SS" Or CurrForm = "Initial" Then
+                                        TimeSteps(NoTimesteps) = CurrForm
+                                    Else
+                                        TimeSteps(NoTimesteps) = NewTimeStep
+                                    End If
+
+                                    NoTimesteps = NoTimesteps + 1
+                                    If NoTimesteps = 2 Then NoNodes = Offset
+                                    If FilterSSTimesteps <> ValidData.NodesOnly Then Offset = 0
+                                    NStateFlag = False
+                                Else
+                                    If CurrForm = "SS" Then
+                                        If LoopCt <> ONLoop Then
+                                            ONLoop = LoopCt
+                                            TimeSteps(NoTimesteps) = CurrForm
+                                            NoTimesteps = NoTimesteps + 1
+                                            If NoTimesteps = 2 Then NoNodes = Offset
+                                            If FilterSSTimesteps <> ValidData.NodesOnly Then Offset = 0
+                                        End If
+                                        NStateFlag = False
+                                    ElseIf CurrForm = "TR" Then
+                                        OldTimeStep = NewTimeStep
+                                        TimeSteps(NoTimesteps) = NewTimeStep
+                                        NoTimesteps = NoTimesteps + 1
+                                        If NoTimesteps = 2 Then NoNodes = Offset
+                                        If FilterSSTimesteps <> ValidData.NodesOnly Then Offset = 0
+                                        NStateFlag = False
+                                    End If
+                                End If
                             End If
 
                             ' A row can reach its slot in pieces: each piece is appended after a
@@ -1221,48 +1263,6 @@ Partial Public Class tarpDataSet
                                 FirstTimeStepIndex = FirstTimeStepIndex + 1
                             End If
 
-                            ' This bookkeeping runs after the row has been stored. The row that
-                            ' opens a new timestep is therefore stored while NoTimesteps still
-                            ' holds the previous count.
-                            If NStateFlag Then
-                                If CurrForm <> OSearchDesc Then
-                                    OSearchDesc = CurrForm
-                                    ONLoop = LoopCt
-                                    OldTimeStep = NewTimeStep
-
-                                    'Ok...this is a weak patch for output at times that actually have a numeric time, but actually
-                                    'correspond to the "SS" solution type.  Instead of checking for values below NoTimesteps, this patch
-                                    'checks for lines, and if the line is SS, it will patch it...
-                                    If CurrForm = "SS" Or CurrForm = "Initial" Then
-                                        TimeSteps(NoTimesteps) = CurrForm
-                                    Else
-                                        TimeSteps(NoTimesteps) = NewTimeStep
-                                    End If
-
-                                    NoTimesteps = NoTimesteps + 1
-                                    If NoTimesteps = 2 Then NoNodes = Offset
-                                    If FilterSSTimesteps <> ValidData.NodesOnly Then Offset = 0
-                                    NStateFlag = False
-                                Else
-                                    If CurrForm = "SS" Then
-                                        If LoopCt <> ONLoop Then
-                                            ONLoop = LoopCt
-                                            TimeSteps(NoTimesteps) = CurrForm
-                                            NoTimesteps = NoTimesteps + 1
-                                            If NoTimesteps = 2 Then NoNodes = Offset
-                                            If FilterSSTimesteps <> ValidData.NodesOnly Then Offset = 0
-                                        End If
-                                        NStateFlag = False
-                                    ElseIf CurrForm = "TR" Then
-                                        OldTimeStep = NewTimeStep
-                                        TimeSteps(NoTimesteps) = NewTimeStep
-                                        NoTimesteps = NoTimesteps + 1
-                                        If NoTimesteps = 2 Then NoNodes = Offset
-                                        If FilterSSTimesteps <> ValidData.NodesOnly Then Offset = 0
-                                        NStateFlag = False
-                                    End If
-                                End If
-                            End If
                         End If
                     End If
 
@@ -1744,7 +1744,7 @@ Partial Public Class tarpDataSet
                                 Case "To_Node"
                                     ToNode = cVector(i)
                                 Case "Value"
-                                    vValue = cVector(i)
+                                    If SourceParameter Like "G*" Then vValue = cVector(i)
                                 Case Else
                             End Select
                         Next
@@ -2107,10 +2107,11 @@ SkipStr:
         End If
 
         ' With one timestep, NoNodes was never set at the second timestep, so it comes from
-        ' Offset. ESATBL and Q[RAISE] fill Offset + FirstTimeStepIndex, so that index is added. An
+        ' Offset. ESATBL and Q[RAISE] fill Offset + FirstTimeStepIndex, so that index is added.
+        ' CSV, Space and Tab counted NoNodes row by row, their Offset being only a flag. An
         ' empty first timestep is labeled SS.
         If NoTimesteps = 1 Then
-            NoNodes = Offset
+            If Not (SourceFormat = "CSV" Or SourceFormat = "Space" Or SourceFormat = "Tab") Then NoNodes = Offset
             If SourceFormat = "ESATBL" Or SearchStr = "Q[RAISE]" Then NoNodes = Offset + FirstTimeStepIndex
             If TimeSteps(0) = "" Then TimeSteps(0) = "SS"
         End If
