@@ -64,20 +64,33 @@ Partial Public Class tarpDataSet
         'If there is no data, then we need to get it
         strComment = "Calling GetCSVData"
         If DebugDataset Then MsgBox(strComment)
-        ' Data is loaded only when CSVData is still empty and MatrixData is not being used. The
-        ' check below runs again in case loading found nothing.
-        If IsNothing(CSVData) And UseMatrixData = False Then
+        ' Data is loaded only when no timestep has been read yet (New() sets NoTimesteps to -1)
+        ' and MatrixData is not being used. The check below runs again in case loading found
+        ' nothing.
+        If NoTimesteps < 1 And UseMatrixData = False Then
             Call GetCSVData()
         End If
 
         'Make sure that there is data to output
-        If IsNothing(CSVData) And UseMatrixData = False Then
+        If NoTimesteps < 1 And UseMatrixData = False Then
             MsgBox("No data found to output")
             Exit Sub
         ElseIf IsNothing(MatrixData) And UseMatrixData = True Then
             MsgBox("No data found to output")
             Exit Sub
         Else
+
+            ' Without UseMatrixData the matrix is filled from CSVData: one row per node, one
+            ' column per timestep.
+            If UseMatrixData = False Then
+                ReDim MatrixData(NoNodes - 1, NoTimesteps - 1)
+                For intIndex2 = 0 To NoNodes - 1
+                    Dim strValues() As String = CSVData(intIndex2).Split(","c)
+                    For intIndex = 0 To NoTimesteps - 1
+                        MatrixData(intIndex2, intIndex) = strValues(intIndex)
+                    Next intIndex
+                Next intIndex2
+            End If
 
             'Store the Filtering Criteria as Range Objects
             strComment = "Storing Data Filtering Criteria"
