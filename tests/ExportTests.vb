@@ -1,5 +1,3 @@
-Imports ToCSV
-
 ' tarpDataSet.WriteDataToCSVFile called first on a fresh data set, as its comment says, and the
 ' file read back.
 Public Class ExportTests
