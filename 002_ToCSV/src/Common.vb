@@ -93,6 +93,8 @@ Module Common
                         End If
                     Next
                 Next
+                'text after the last delimiter was stored as the final field above
+                If ArrayCounter <= Len(InputStr) Then NoEntries += 1
                 ReDim Preserve ParsedStrings(NoEntries)
                 ParseString = ParsedStrings
             End If
@@ -226,7 +228,7 @@ Exit_Point:
                                 SecondArray(UpperLimit, n) = intTemp
                             Next
                         Else
-                            If SortIndexFor2D <= UBound(SecondArray, 1) Then
+                            If SortIndexFor2D <= UBound(SecondArray, 2) Then
                                 intTemp = SecondArray(LowerLimit, SortIndexFor2D)
                                 SecondArray(LowerLimit, SortIndexFor2D) = SecondArray(UpperLimit, SortIndexFor2D)
                                 SecondArray(UpperLimit, SortIndexFor2D) = intTemp
@@ -241,7 +243,7 @@ Exit_Point:
                                 ThirdArray(UpperLimit, m) = intTemp
                             Next
                         Else
-                            If SortIndexFor2D <= UBound(ThirdArray, 1) Then
+                            If SortIndexFor2D <= UBound(ThirdArray, 2) Then
                                 intTemp = ThirdArray(LowerLimit, SortIndexFor2D)
                                 ThirdArray(LowerLimit, SortIndexFor2D) = ThirdArray(UpperLimit, SortIndexFor2D)
                                 ThirdArray(UpperLimit, SortIndexFor2D) = intTemp
@@ -256,7 +258,7 @@ Exit_Point:
                                 FourthArray(UpperLimit, l) = intTemp
                             Next
                         Else
-                            If SortIndexFor2D <= UBound(FourthArray, 1) Then
+                            If SortIndexFor2D <= UBound(FourthArray, 2) Then
                                 intTemp = FourthArray(LowerLimit, SortIndexFor2D)
                                 FourthArray(LowerLimit, SortIndexFor2D) = FourthArray(UpperLimit, SortIndexFor2D)
                                 FourthArray(UpperLimit, SortIndexFor2D) = intTemp
@@ -271,7 +273,7 @@ Exit_Point:
                                 FifthArray(UpperLimit, k) = intTemp
                             Next
                         Else
-                            If SortIndexFor2D <= UBound(FifthArray, 1) Then
+                            If SortIndexFor2D <= UBound(FifthArray, 2) Then
                                 intTemp = FifthArray(LowerLimit, SortIndexFor2D)
                                 FifthArray(LowerLimit, SortIndexFor2D) = FifthArray(UpperLimit, SortIndexFor2D)
                                 FifthArray(UpperLimit, SortIndexFor2D) = intTemp
@@ -299,8 +301,8 @@ ErrorInQuickSort:
                 Value1 = Len(Value1)
                 Value2 = Len(Value2)
             Else
-                Value1 = CInt(Value1)
-                Value2 = CInt(Value2)
+                Value1 = CDbl(Value1)
+                Value2 = CDbl(Value2)
             End If
             CompareValues = False
             If (">=" = CompareType Or "GE" = CompareType) And Value1 >= Value2 Then
@@ -363,6 +365,8 @@ ErrorInQuickSort:
                 'if we reach this point we know that all the fields were equal upto that point
                 CompareValues = IIf(NoFields > NoFields2, False, True)
                 If CompareType Like "*<*" Then CompareValues = Not CompareValues
+                'with as many fields on each side the two values are equal
+                If NoFields = NoFields2 Then CompareValues = (CompareType = ">=" Or CompareType = "GE" Or CompareType = "<=" Or CompareType = "LE" Or CompareType = "=" Or CompareType = "EQ")
             End If
         End If
     End Function
@@ -472,7 +476,7 @@ ErrorInGetDrivesList:
 
     Sub GenericRead(ByVal FileStr As String)
         Dim FS As New Scripting.FileSystemObject, FileLen As Single, LineIn As String, IncrementAmount, PrevIncrement As Byte, FileReader As StreamReader, BytesCounter As Single
-        Stop
+        If Diagnostics.Debugger.IsAttached Then Stop
         If Not FS.FileExists(FileStr) Then
         Else
             FileLen = CSng(FS.GetFile(FileStr).Size)
@@ -483,7 +487,7 @@ ErrorInGetDrivesList:
                 LineIn = FileReader.ReadLine
                 If IsNothing(LineIn) Then Exit Do
                 BytesCounter += LineIn.Length + 2
-                If CByte(BytesCounter / FileLen * 100) > PrevIncrement Then PrevIncrement += IncrementAmount
+                If CInt(BytesCounter / FileLen * 100) > PrevIncrement Then PrevIncrement += IncrementAmount
             Loop
             FileReader.Close()
             FileReader = Nothing

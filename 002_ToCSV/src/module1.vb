@@ -90,8 +90,9 @@ Module Module1
             With TDS
                 Dim SourceParameter As String
                 ' Expects "-PARAM path". Only the first space splits them, so the path may itself
-                ' contain spaces.
-                SourceParameter = CL.Substring(0, CL.IndexOf(" "))
+                ' contain spaces. Without a space the whole string is the parameter, and the file
+                ' is then not found.
+                SourceParameter = CL.Split(" "c)(0)
                 ' The leading "-" is optional.
                 If SourceParameter.Substring(0, 1) = "-" Then SourceParameter = SourceParameter.Substring(1)
                 Select Case SourceParameter

@@ -138,7 +138,7 @@ Partial Public Class tarpDataSet
         FilterSSTimesteps = ValidData.AllData ' Ensure SS results are not filtered
         LogWin = Nothing
         ' Upper bound 10000; the end of the loop grows these when fewer than 100 slots remain.
-        ' TimeSteps has upper bound 1000.
+        ' TimeSteps has upper bound 1000 and grows the same way.
         CSVData = New String(10000) {}  ' redimension CSVData to a large number so we don't run out of areas (hopefully?)
         NodeList = New String(10000) {}
         NodeTypeList = New String(10000) {}
@@ -424,7 +424,7 @@ Partial Public Class tarpDataSet
                                             CSVData(j) = CSVData(j) & "," & StrArray(i).Substring(StrArray(i).IndexOf("=") + 1).Trim
                                             Offset = j + 1
                                             Exit For
-                                        ElseIf NodeList(j).Trim = "" Then
+                                        ElseIf Trim(NodeList(j)) = "" Then
                                             Exit For
                                         End If
                                     Next
@@ -1806,13 +1806,15 @@ Partial Public Class tarpDataSet
                     End If
             End Select
 SkipStr:
-            ' Keeps at least 100 free slots past Offset + FirstTimeStepIndex. NodeTypeList and
-            ' CSVData take NodeList's new bound, so all three stay the same length.
-            If Offset + FirstTimeStepIndex + 100 > NodeList.GetUpperBound(0) Then
+            ' Keeps at least 100 free slots past Offset + FirstTimeStepIndex, and past NoNodes for
+            ' the readers that count rows in NoNodes. NodeTypeList and CSVData take NodeList's new
+            ' bound, so all three stay the same length. TimeSteps keeps 100 free slots likewise.
+            If Offset + FirstTimeStepIndex + 100 > NodeList.GetUpperBound(0) Or NoNodes + 100 > NodeList.GetUpperBound(0) Then
                 ReDim Preserve NodeList(NodeList.GetUpperBound(0) + 10000)
                 ReDim Preserve NodeTypeList(NodeList.GetUpperBound(0))
                 ReDim Preserve CSVData(NodeList.GetUpperBound(0))
             End If
+            If NoTimesteps + 100 > TimeSteps.GetUpperBound(0) Then ReDim Preserve TimeSteps(TimeSteps.GetUpperBound(0) + 1000)
             ' If the percent read exceeds the percent read limit, increase the percent read limit by 5%
             If CByte(PercentRead / TotalLines * 100) >= PercentLimit + DivBy Then PercentLimit = PercentLimit + DivBy
         Loop
@@ -1913,6 +1915,8 @@ SkipStr:
                 ' it is missing, a message is shown and the method returns before the arrays are
                 ' trimmed.
                 HFluxFile = ADoc.GetParentFolderName(SourceFile) & "\" & ADoc.GetBaseName(SourceFile) & ".hrl"
+                ' The source file has been read to its end, so its reader is closed first.
+                Thermal85File.Close()
 
                 If Not ADoc.FileExists(HFluxFile) Then
                     MsgBox("Dataset File " & HFluxFile & " not found for " & SheetName)
@@ -2126,14 +2130,17 @@ SkipStr:
                 ' Commas in the name become semicolons before the key search.
                 NodeList(i) = NodeList(i).Replace(",", ";") 'replace all commas with semi-colons
                 ' Any Z in the name starts a key, read up to the next colon. A key found in
-                ' CellFileList is removed together with its colon. A key not found shows a message
-                ' and ends processing of that name.
-                Do While NodeList(i).IndexOf("Z") <> -1
-                    ZKey = NodeList(i).Substring(NodeList(i).IndexOf("Z"))
+                ' CellFileList gives way to the path stored after it. TempStr, where each key found
+                ' is removed with its colon, is the one searched, so a Z in a path is no key. A key
+                ' not found shows a message and ends processing of that name.
+                TempStr = NodeList(i)
+                Do While TempStr.IndexOf("Z") <> -1
+                    ZKey = TempStr.Substring(TempStr.IndexOf("Z"))
                     ZKey = ZKey.Substring(0, ZKey.IndexOf(":"))
                     For j = 0 To RowCt
                         If ZKey = CellFileList(j) Then
-                            NodeList(i) = ReplaceString(NodeList(i), ZKey & ":", "")
+                            TempStr = ReplaceString(TempStr, ZKey & ":", "")
+                            NodeList(i) = ReplaceString(NodeList(i), ZKey & ":", CellFileList(j + 1) & ":")
                             Exit For
                         End If
                     Next j
@@ -2271,6 +2278,7 @@ ErrHandler:
                              vbCrLf & "Last InputStr was " & vbCrLf & InputStr & vbCrLf & Err.Description & vbCrLf & "at line number " & Err.Erl)
         End If
         ErrorEncountered = True
+        If IsNothing(Thermal85File) = False Then Thermal85File.Close()
         Exit Sub
         Resume
 

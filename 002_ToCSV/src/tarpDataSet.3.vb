@@ -158,7 +158,7 @@ Partial Public Class tarpDataSet
                 NoOutputNodes = 0
 
                 'Once the first value has been written out, then we know that we can start at j = 1
-                For intIndex2 = 0 To IIf(NoNodes > intMaxCol, intMaxCol, NoNodes - 1)
+                For intIndex2 = 0 To IIf(NoNodes > intMaxCol, intMaxCol - 1, NoNodes - 1)
 
                     'If we are filtering results, then first check to make sure that we actually
                     If FilterOutput = False OrElse (FilterOutput = True And RangeNode.CheckRange(NodeList(intIndex2))) Then
@@ -193,7 +193,7 @@ Partial Public Class tarpDataSet
                         End If
 
                         'Loop over each NODE (looping over columns)
-                        For intIndex2 = 0 To IIf(NoNodes > intMaxCol, intMaxCol, NoNodes - 1)
+                        For intIndex2 = 0 To IIf(NoNodes > intMaxCol, intMaxCol - 1, NoNodes - 1)
                             ' This uses the same node bound and filter test as the header loop, so
                             ' each value lands under its own node's heading.
                             If FilterOutput = False OrElse (FilterOutput = True And RangeNode.CheckRange(NodeList(intIndex2))) Then
@@ -222,6 +222,9 @@ Partial Public Class tarpDataSet
                                         strOutput = strOutput & " + " & ConversionArray(1, ConvertParam1From, ConvertParam1To, 1)
                                     ElseIf SourceParameter = "Q" Then
                                         strOutput = strOutput & " * " & ConversionArray(2, ConvertParam1From, ConvertParam1To, 0)
+                                    ElseIf SourceParameter = "Q""" Then
+                                        strOutput = strOutput & " * " & ConversionArray(2, ConvertParam1From, ConvertParam1To, 0)
+                                        strOutput = strOutput & " / " & ConversionArray(3, ConvertParam1From, ConvertParam1To, 0)
                                     ElseIf SourceParameter = "G" Then
                                         ' For conduit data the factor depends on the node type. L
                                         ' uses the Param1 units with table 4, and R uses the
@@ -232,6 +235,8 @@ Partial Public Class tarpDataSet
                                         ElseIf NodeTypeList(intIndex2) = "R" Then
                                             strOutput = strOutput & " * " & ConversionArray(3, ConvertParam2From, ConvertParam2To, 0)
                                         End If
+                                    ElseIf SourceParameter = "C" Then
+                                        strOutput = strOutput & " * " & ConversionArray(6, ConvertParam1From, ConvertParam1To, 0)
                                     End If
                                 Else
                                     'If this doesn't work, just copy the original string to the spreadsheet
@@ -247,11 +252,11 @@ Partial Public Class tarpDataSet
                         'Increment the number of output timesteps
                         NoOutputTimeSteps = NoOutputTimeSteps + 1
 
-                        'Identify when the number of columns has been exceeded
-                        If NoOutputTimeSteps = intMaxRow Then Exit For
-
                         'Write the Output
                         objFile.WriteLine(strOutput)
+
+                        'Identify when the row limit has been reached
+                        If NoOutputTimeSteps = intMaxRow Then Exit For
 
                     End If
                 Next intIndex
@@ -380,7 +385,7 @@ Partial Public Class tarpDataSet
                                         strOutput = strOutput & " * " & ConversionArray(2, ConvertParam1From, ConvertParam1To, 0)
                                     ElseIf SourceParameter = "Q""" Then
                                         strOutput = strOutput & " * " & ConversionArray(2, ConvertParam1From, ConvertParam1To, 0)
-                                        strOutput = strOutput & " \ " & ConversionArray(3, ConvertParam1From, ConvertParam1To, 0)
+                                        strOutput = strOutput & " / " & ConversionArray(3, ConvertParam1From, ConvertParam1To, 0)
                                     ElseIf SourceParameter = "G" Then
                                         ' L uses the Param1 units with table 4, and R uses the
                                         ' Param2 units with table 3. Any other type gets no

@@ -139,17 +139,17 @@ Partial Public Class tarpDataSet
         LastCycleStartFiltered = -1
         LastCycleEndFiltered = -1
 
-        ' Upper bounds are inclusive, giving 6 time rows, 11 by 11 from/to unit slots, and 2
-        ' entries per pair (ratio, increment).
-        ReDim ConversionArray(5, 10, 10, 1)
-        ReDim ConversionUnits(5, 10)
+        ' Upper bounds are inclusive, giving 7 tables (0 time, 1 T, 2 Q, 3 R and area, 4 L, 6 C),
+        ' 11 by 11 from/to unit slots, and 2 entries per pair (ratio, increment).
+        ReDim ConversionArray(6, 10, 10, 1)
+        ReDim ConversionUnits(6, 10)
         Dim i, j As Integer
 
         ' Set Conversions to Unity
-        For i = 0 To 5
+        For i = 0 To 6
             ' Only the diagonal is filled, so converting a unit to itself is the identity;
             ' off-diagonal pairs stay 0 until set.
-            For j = 0 To 9
+            For j = 0 To 10
                 ' Set Conversion ratio to 1
                 ConversionArray(i, j, j, 0) = 1
                 ' Set Increments to 0
