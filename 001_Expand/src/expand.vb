@@ -170,6 +170,7 @@ Module Expand
 
                 ' LineRead is still Nothing after the pop, so the checks below skip it and the
                 ' next pass reads on in the parent file.
+                InputStreams(StreamInIndex).Close()
                 StreamInIndex = StreamInIndex - 1
 
             Else
@@ -349,7 +350,7 @@ Module Expand
 
                     Else
                         Console.WriteLine("Include File " + ExpandingFile + " not found")
-                        Stop
+                        Err.Raise(53)
                     End If
                 Else
                     If Not IsNothing(LineRead) Then
@@ -384,18 +385,22 @@ Module Expand
 PROC_ERR:
         ' Every reader and writer is closed before the copy. The slot 0 writer still holds the
         ' input file open, and the backup is then copied back over the partly written input.
+        ' Before the stream arrays exist the input has not been opened for writing, so there is
+        ' nothing to restore.
         ErrorEncountered = True
-        Stop
+        If Diagnostics.Debugger.IsAttached Then Stop
         Console.WriteLine("Error encountered...Restoring original files")
-        For i = 0 To InputStreams.GetUpperBound(0)
-            If Not IsNothing(InputStreams(i)) Then InputStreams(i).Close()
-        Next
+        If Not IsNothing(InputStreams) Then
+            For i = 0 To InputStreams.GetUpperBound(0)
+                If Not IsNothing(InputStreams(i)) Then InputStreams(i).Close()
+            Next
 
-        For i = 0 To OutputStreams.GetUpperBound(0)
-            If Not IsNothing(OutputStreams(i)) Then OutputStreams(i).Close()
-        Next
+            For i = 0 To OutputStreams.GetUpperBound(0)
+                If Not IsNothing(OutputStreams(i)) Then OutputStreams(i).Close()
+            Next
 
-        fs.CopyFile(ParentName, InputFile, True)
+            fs.CopyFile(ParentName, InputFile, True)
+        End If
 
         'Original InputFile restored
         Exit Sub
