@@ -154,7 +154,7 @@ Sub Main()
                 Console.WriteLine("Collapsing Included file " & TempString & "...")
                 Writer(WriteIndex).WriteLine(Line)
                 WriteIndex += 1
-                If TempString Like "[a-z]:*\" Or TempString Like "[A-Z]:*\" Or TempString Like "[a-z]:*/" Or TempString Like "[A-Z]:*/" Then
+                If TempString Like "[a-z]:\*" Or TempString Like "[A-Z]:\*" Or TempString Like "[a-z]:/*" Or TempString Like "[A-Z]:/*" Or TempString Like "[\/]*" Then
                 Else
                     TempString = FSO.GetParentFolderName(CurrentString) & "\" & TempString
                 End If
@@ -188,13 +188,16 @@ Sub Main()
 Err_Main:
     ErrorEncountered = True
     Console.WriteLine("Error encountered...Restoring original files")
-    For y = 0 To Reader.GetUpperBound(0)
-        If Not IsNothing(Reader(y)) Then Reader(y).Close()
-    Next
-    For y = 0 To Writer.GetUpperBound(0)
-        If Not IsNothing(Writer(y)) Then Writer(y).Close()
-    Next
-    FSO.CopyFile(BackupFile, CurrentString, True)
+    ' Before the arrays are sized the input has not been opened for writing: nothing to restore.
+    If Not IsNothing(Reader) Then
+        For y = 0 To Reader.GetUpperBound(0)
+            If Not IsNothing(Reader(y)) Then Reader(y).Close()
+        Next
+        For y = 0 To Writer.GetUpperBound(0)
+            If Not IsNothing(Writer(y)) Then Writer(y).Close()
+        Next
+        FSO.CopyFile(BackupFile, CurrentString, True)
+    End If
     Exit Sub
     Resume
 End Sub
