@@ -430,7 +430,7 @@ Partial Public Class tarpDataSet
                                     Next
                                     If Offset = -1 Then
                                         MsgBox("Error: Node " & OSubName & "." & StrArray(i).Substring(0, StrArray(i).IndexOf("=")).Trim & " has not been found in previous output timesteps")
-                                        Stop
+                                        If Diagnostics.Debugger.IsAttached Then Stop
                                     End If
                                 End If
                             End If
