@@ -87,7 +87,7 @@ Partial Public Class tarpDataSet
         Dim PercentRead As Single                               ' Percentage of file size read in in Bytes
         Dim Thermal85File As StreamReader
         Dim QEntity As String
-        Dim ADoc As Scripting.FileSystemObject = New Scripting.FileSystemObjectClass         ' Define a file descriptor for the dataset
+        Dim FSO As New Scripting.FileSystemObject        ' Define a file descriptor for the dataset
         Dim cAttribStr As String
         Dim GFFRecords() As String
         Dim cVector() As String
@@ -175,7 +175,7 @@ Partial Public Class tarpDataSet
         End If
         If DebugDataset Then MsgBox(SheetStructure_CheckPoint)
         ' Each failed check shows a message and returns before the file is opened.
-        If ADoc.FileExists(SourceFile) = False Then
+        If FSO.FileExists(SourceFile) = False Then
             MsgBox("Dataset File " & SourceFile & " not found for " & SheetName)
             Exit Sub
         ElseIf SourceFormat = "" Then
@@ -193,7 +193,7 @@ Partial Public Class tarpDataSet
             LogWin.WriteLine(SheetStructure_CheckPoint)
         End If
         If DebugDataset Then MsgBox(SheetStructure_CheckPoint)
-        TotalLines = ADoc.GetFile(SourceFile).Size
+        TotalLines = FSO.GetFile(SourceFile).Size
         Thermal85File = New StreamReader(SourceFile)
         PercentRead = 0
         PercentLimit = 5
@@ -1914,18 +1914,18 @@ SkipStr:
                 ' The calls come from the .hrl file with the same base name in the same folder. If
                 ' it is missing, a message is shown and the method returns before the arrays are
                 ' trimmed.
-                HFluxFile = ADoc.GetParentFolderName(SourceFile) & "\" & ADoc.GetBaseName(SourceFile) & ".hrl"
+                HFluxFile = FSO.GetParentFolderName(SourceFile) & "\" & FSO.GetBaseName(SourceFile) & ".hrl"
                 ' The source file has been read to its end, so its reader is closed first.
                 Thermal85File.Close()
 
-                If Not ADoc.FileExists(HFluxFile) Then
+                If Not FSO.FileExists(HFluxFile) Then
                     MsgBox("Dataset File " & HFluxFile & " not found for " & SheetName)
                     Exit Sub
                 End If
                 ' Open the file for processing and store number of bytes in the file for progress and initialize lines and percent read
                 SheetStructure_CheckPoint = "Opening TextStream"
                 If DebugDataset Then MsgBox(SheetStructure_CheckPoint)
-                TotalLines = ADoc.GetFile(HFluxFile).Size
+                TotalLines = FSO.GetFile(HFluxFile).Size
                 Thermal85File = New StreamReader(HFluxFile)
                 PercentRead = 0
                 PercentLimit = 5
@@ -2153,7 +2153,7 @@ SkipStr:
         End If
         Thermal85File.Close()
         Thermal85File = Nothing
-        ADoc = Nothing
+        FSO = Nothing
 
         SheetStructure_CheckPoint = "Redimensioning the Data Arrays"
         If IsNothing(LogWin) = False Then

@@ -77,11 +77,6 @@ Namespace Scripting
 
     End Class
 
-    ' Callers that write New FileSystemObjectClass get the same object.
-    Public Class FileSystemObjectClass
-        Inherits FileSystemObject
-    End Class
-
     Public Class File
         Public ReadOnly Size As Long
         Friend Sub New(ByVal Length As Long)
