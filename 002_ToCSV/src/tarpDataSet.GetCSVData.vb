@@ -54,7 +54,7 @@ Partial Public Class tarpDataSet
         Dim OldTimeStep As String
         Dim OSubName As String
         Dim StrArray() As String
-        Dim [cType] As String
+        Dim NodeType As String
         Dim ZentsArray() As String
         Dim BuiltInString As String                             ' Used to cache built-in (i.e. non-delimited).  If a string output line is matched with another built-in string, then the contents of cBuiltInString are pasted into teh CSVData array.
         Dim IntBuffer As Integer
@@ -266,19 +266,19 @@ Partial Public Class tarpDataSet
                         OSearchDesc = CurrForm
                         CurrForm = "TR"
                     ElseIf InputStr Like "DIFFUSION NODES*" Then
-                        [cType] = "D"
+                        NodeType = "D"
                     ElseIf InputStr Like "ARITHMETIC NODES*" Then
-                        [cType] = "A"
+                        NodeType = "A"
                     ElseIf InputStr Like "BOUNDARY NODES*" Then
-                        [cType] = "B"
+                        NodeType = "B"
                     ElseIf InputStr Like "HEATER NODES*" Then
-                        [cType] = "H"
+                        NodeType = "H"
                     ElseIf InputStr Like "LINEAR CONDUCTORS*" Then
-                        [cType] = "L"
+                        NodeType = "L"
                     ElseIf InputStr Like "RADIATIVE CONDUCTORS*" Then
-                        [cType] = "R"
+                        NodeType = "R"
                     ElseIf InputStr Like "RADIATION CONDUCTORS*" Then
-                        [cType] = "R"
+                        NodeType = "R"
                     ElseIf InputStr Like "PROBLEM TIME*" Then
                         ' In both Steady State and transient solutions, SINDA85 documents initial (and only) timestep as "PROBLEM TIME"
                         SheetStructure_CheckPoint = "Found Problem Time"
@@ -396,11 +396,10 @@ Partial Public Class tarpDataSet
                         ' records the names; later timesteps append "," & value to the same slot.
                         For i = 1 To NoStrings - 1 'This was originally set to 1 To NoDataLines, but had to be changed owing to some difference in execution
                             If NoTimesteps = 1 Then
-                                ' Both branches of the IIf give an empty string, so the key is
-                                ' always OSubName.name. The comparisons below must build it the
-                                ' same way.
-                                NodeList(Offset) = IIf([cType] = "R", "", "") & OSubName & "." & StrArray(i).Substring(0, StrArray(i).IndexOf("=")).Trim
-                                NodeTypeList(Offset) = [cType]
+                                ' The key is OSubName.name. The comparisons below must build it
+                                ' the same way.
+                                NodeList(Offset) = OSubName & "." & StrArray(i).Substring(0, StrArray(i).IndexOf("=")).Trim
+                                NodeTypeList(Offset) = NodeType
                                 CSVData(Offset) = StrArray(i).Substring(StrArray(i).IndexOf("=") + 1).Trim
                                 Offset = Offset + 1
                             Else
@@ -408,7 +407,7 @@ Partial Public Class tarpDataSet
                                 ' On a mismatch the list is searched up to the first empty name,
                                 ' and a match sets Offset just past it, so the next entries are
                                 ' tried in order from there. The message appears once per read.
-                                If NodeList(Offset) = IIf([cType] = "R", "", "") & OSubName & "." & StrArray(i).Substring(0, StrArray(i).IndexOf("=")).Trim Then
+                                If NodeList(Offset) = OSubName & "." & StrArray(i).Substring(0, StrArray(i).IndexOf("=")).Trim Then
                                     CSVData(Offset) = CSVData(Offset) & "," & StrArray(i).Substring(StrArray(i).IndexOf("=") + 1).Trim
                                     Offset = Offset + 1
                                 Else
@@ -420,7 +419,7 @@ Partial Public Class tarpDataSet
                                     End If
                                     Offset = -1
                                     For j = 0 To NodeList.GetUpperBound(0)
-                                        If NodeList(j) = IIf([cType] = "R", "", "") & OSubName & "." & StrArray(i).Substring(0, StrArray(i).IndexOf("=")).Trim Then
+                                        If NodeList(j) = OSubName & "." & StrArray(i).Substring(0, StrArray(i).IndexOf("=")).Trim Then
                                             CSVData(j) = CSVData(j) & "," & StrArray(i).Substring(StrArray(i).IndexOf("=") + 1).Trim
                                             Offset = j + 1
                                             Exit For
@@ -870,9 +869,9 @@ Partial Public Class tarpDataSet
                         ' GL lines are linear conductors. Any other match, such as GR, is
                         ' radiative.
                         If InputStr.Trim Like "GL*" Then
-                            [cType] = "L"
+                            NodeType = "L"
                         Else
-                            [cType] = "R"
+                            NodeType = "R"
                         End If
 
                         For i = 1 To NoStrings - 1
@@ -892,7 +891,7 @@ Partial Public Class tarpDataSet
                             If CInt(VarArray(0)) < CInt(VarArray(1)) Then
                                 If NoTimesteps = 1 Then
                                     NodeList(Offset + FirstTimeStepIndex) = StrArray(i).Substring(0, StrArray(i).IndexOf("=") - 1).Trim
-                                    NodeTypeList(Offset + FirstTimeStepIndex) = [cType]
+                                    NodeTypeList(Offset + FirstTimeStepIndex) = NodeType
                                     If SearchStr = "Q[RAISE]" Then
                                         If CSVData(Offset + FirstTimeStepIndex) = "" Then
                                             CSVData(Offset + FirstTimeStepIndex) = StrArray(i).Substring(StrArray(i).IndexOf("=") + 1).Trim
@@ -1381,12 +1380,12 @@ Partial Public Class tarpDataSet
                             ' For conductors the type restarts as L at the first entry of a block.
                             ' Once a value below 1e-8 is seen, that entry and every later entry in
                             ' the block are typed R.
-                            If Offset = 0 And SourceParameter = "G" Then [cType] = "L"
+                            If Offset = 0 And SourceParameter = "G" Then NodeType = "L"
                             If NoTimesteps = 1 Then
                                 NodeList(Offset) = StrArray(i).Substring(0, StrArray(i).IndexOf("=")).Trim
                                 CSVData(Offset) = StrArray(i).Substring(StrArray(i).IndexOf("=") + 1).Trim
-                                If CSng(CSVData(Offset)) < 0.00000001 Then [cType] = "R"
-                                NodeTypeList(Offset) = [cType]
+                                If CSng(CSVData(Offset)) < 0.00000001 Then NodeType = "R"
+                                NodeTypeList(Offset) = NodeType
                                 Offset = Offset + 1
                             Else
                                 CSVData(Offset) = CSVData(Offset) & "," & StrArray(i).Substring(StrArray(i).IndexOf("=") + 1).Trim
