@@ -10,7 +10,7 @@ Module Collapse
 Sub Main()
 
     Dim FSO As New Scripting.FileSystemObject
-    Dim Property_File_Path As String
+    Dim FileName As String
 
     On Error GoTo Err_Main
 
@@ -47,7 +47,7 @@ Sub Main()
     End If
 
     Dim Line As String
-    Dim TempString, BackupFile, ConString, CurrentString As String
+    Dim IncludeFile, BackupFile, Card, InputFile As String
     Dim y As Long
     Dim Reader() As StreamReader
     Dim Writer() As StreamWriter
@@ -70,10 +70,10 @@ Sub Main()
         End
     End If
 
-    Property_File_Path = Command().ToString.Trim.ToUpper
-    Property_File_Path = Property_File_Path.Replace("""", "")
+    FileName = Command().ToString.Trim.ToUpper
+    FileName = FileName.Replace("""", "")
 
-    If Property_File_Path.Trim = "" Then
+    If FileName.Trim = "" Then
         Console.WriteLine("COLLAPSE.EXE")
         Console.WriteLine("-------------------------------------------------")
         Console.WriteLine("No Input File or Format Specified")
@@ -83,7 +83,7 @@ Sub Main()
         Exit Sub
     End If
 
-    If Property_File_Path.Trim() = "/?" Or Property_File_Path.Trim = "-?" Or Property_File_Path.Trim = "/H" Or Property_File_Path.Trim = "-H" Or Property_File_Path.Trim = "/HELP" Or Property_File_Path.Trim = "-HELP" Then
+    If FileName.Trim() = "/?" Or FileName.Trim = "-?" Or FileName.Trim = "/H" Or FileName.Trim = "-H" Or FileName.Trim = "/HELP" Or FileName.Trim = "-HELP" Then
         Console.WriteLine("COLLAPSE.EXE")
         Console.WriteLine("-------------------------------------------------")
         Console.WriteLine("Usage: Collapse.exe filename")
@@ -93,25 +93,25 @@ Sub Main()
     End If
 
     On Error GoTo Err_Main
-    ConString = ""
+    Card = ""
 
-    CurrentString = Property_File_Path.Replace("""", "").Trim
-    If Not FSO.FileExists(CurrentString) Then
+    InputFile = FileName.Replace("""", "").Trim
+    If Not FSO.FileExists(InputFile) Then
         Console.WriteLine("COLLAPSE.EXE")
         Console.WriteLine("-------------------------------------------------")
-        Console.WriteLine("Input File not found: " & CurrentString)
+        Console.WriteLine("Input File not found: " & InputFile)
         Console.WriteLine("Usage: Collapse.exe filename")
         Console.WriteLine("Where: filename = Valid Input file including path")
         Console.WriteLine("-------------------------------------------------")
         Exit Sub
     End If
 
-    If FSO.GetParentFolderName(CurrentString) = "" Then
-        BackupFile = FSO.GetBaseName(CurrentString) & ".orig.bak"
+    If FSO.GetParentFolderName(InputFile) = "" Then
+        BackupFile = FSO.GetBaseName(InputFile) & ".orig.bak"
     Else
-        BackupFile = FSO.GetParentFolderName(CurrentString) & "\" & FSO.GetBaseName(Property_File_Path) & ".orig.bak"
+        BackupFile = FSO.GetParentFolderName(InputFile) & "\" & FSO.GetBaseName(FileName) & ".orig.bak"
     End If
-    FSO.CopyFile(Property_File_Path, BackupFile, True)
+    FSO.CopyFile(FileName, BackupFile, True)
     ChDir(FSO.GetParentFolderName(BackupFile))
 
     ReDim Reader(10)
@@ -120,15 +120,15 @@ Sub Main()
     WriteIndex = 0
 
     Reader(ReadIndex) = New StreamReader(BackupFile)
-    Writer(WriteIndex) = New StreamWriter(CurrentString)
+    Writer(WriteIndex) = New StreamWriter(InputFile)
 
     Do
         Line = Reader(ReadIndex).ReadLine
-        If ConString = "" And Not IsNothing(Line) Then
+        If Card = "" And Not IsNothing(Line) Then
             If (Line.Trim Like "C [*][*][*]TARP[*][*][*] $ADD*") Or (Line.Trim Like "C [*][*][*]TARP[*][*][*] $INCLUDE*") Then
-                ConString = "SINDA/G"
+                Card = "SINDA/G"
             ElseIf (Line.Trim Like "C [*][*][*]TARP[*][*][*] INCLUDE*") Or (Line.Trim Like "C [*][*][*]TARP[*][*][*] INSERT*") Then
-                ConString = "SINDA85"
+                Card = "SINDA85"
             End If
         End If
         If IsNothing(Line) Then
@@ -143,22 +143,22 @@ Sub Main()
                 Line = Reader(ReadIndex).ReadLine
                 Line = Line.Substring(12).Trim
                 If Line.ToUpper.Trim Like "$ADD*" Then
-                    TempString = Line.Substring(4).Trim
+                    IncludeFile = Line.Substring(4).Trim
                 ElseIf Line.ToUpper.Trim Like "$INCLUDE*" Then
-                    TempString = Line.Substring(8).Trim
+                    IncludeFile = Line.Substring(8).Trim
                 ElseIf Line.ToUpper.Trim Like "INCLUDE*" Then
-                    TempString = Line.Substring(7).Trim
+                    IncludeFile = Line.Substring(7).Trim
                 ElseIf Line.ToUpper.Trim Like "INSERT*" Then
-                    TempString = Line.Substring(6).Trim
+                    IncludeFile = Line.Substring(6).Trim
                 End If
-                Console.WriteLine("Collapsing Included file " & TempString & "...")
+                Console.WriteLine("Collapsing Included file " & IncludeFile & "...")
                 Writer(WriteIndex).WriteLine(Line)
                 WriteIndex += 1
-                If TempString Like "[a-z]:\*" Or TempString Like "[A-Z]:\*" Or TempString Like "[a-z]:/*" Or TempString Like "[A-Z]:/*" Or TempString Like "[\/]*" Then
+                If IncludeFile Like "[a-z]:\*" Or IncludeFile Like "[A-Z]:\*" Or IncludeFile Like "[a-z]:/*" Or IncludeFile Like "[A-Z]:/*" Or IncludeFile Like "[\/]*" Then
                 Else
-                    TempString = FSO.GetParentFolderName(CurrentString) & "\" & TempString
+                    IncludeFile = FSO.GetParentFolderName(InputFile) & "\" & IncludeFile
                 End If
-                Writer(WriteIndex) = New StreamWriter(TempString)
+                Writer(WriteIndex) = New StreamWriter(IncludeFile)
             Else
                 If Line.Length < 12 Then
                     Writer(WriteIndex).WriteLine(Line)
@@ -196,7 +196,7 @@ Err_Main:
         For y = 0 To Writer.GetUpperBound(0)
             If Not IsNothing(Writer(y)) Then Writer(y).Close()
         Next
-        FSO.CopyFile(BackupFile, CurrentString, True)
+        FSO.CopyFile(BackupFile, InputFile, True)
     End If
     Exit Sub
     Resume
