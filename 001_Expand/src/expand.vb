@@ -59,7 +59,7 @@ Module Expand
 
         Dim i As Int64
         Dim LineRead As String
-        Dim ParentName As String
+        Dim BackupFile As String
         Dim nextFilename As String
         Dim ExpandingFile As String
         Dim Card As String
@@ -125,14 +125,14 @@ Module Expand
         ' The backup sits beside the input as the base name plus ".orig.bak", so C:\RUN\MODEL.INP
         ' gives C:\RUN\MODEL.orig.bak. It is overwritten on every run and kept after success.
         If fs.GetParentFolderName(InputFile) = "" Then
-            ParentName = fs.GetBaseName(InputFile) + ".orig.bak"
+            BackupFile = fs.GetBaseName(InputFile) + ".orig.bak"
         Else
-            ParentName = fs.GetParentFolderName(InputFile) + "\" + fs.GetBaseName(FileName) + ".orig.bak"
+            BackupFile = fs.GetParentFolderName(InputFile) + "\" + fs.GetBaseName(FileName) + ".orig.bak"
         End If
         ' The backup is written before the input file is reopened for writing at the next step.
         ' The StreamWriter truncates the input file, so every line is read back from the backup,
         ' and the error handler restores from it.
-        fs.CopyFile(FileName, ParentName, True)
+        fs.CopyFile(FileName, BackupFile, True)
         ' Fixed stacks of 11 slots (0 to 10). Slot 0 reads the backup, and each include that is
         ' found pushes one reader. Nesting deeper than 10 runs past the array bounds and lands in
         ' PROC_ERR. Output always goes to slot 0 because StreamOutIndex never changes.
@@ -144,7 +144,7 @@ Module Expand
         StreamOutIndex = 0
 
         'create input file and copy lines to output file
-        InputStreams(StreamInIndex) = New StreamReader(ParentName)
+        InputStreams(StreamInIndex) = New StreamReader(BackupFile)
         OutputStreams(StreamOutIndex) = New StreamWriter(InputFile)
 
         'Read intput stream until Nothing encountered
@@ -209,7 +209,6 @@ Module Expand
 
             If IsNothing(LineRead) Then
                 'do nothing
-                LineRead = LineRead
             Else
                 'check for INCLUDE or INSERT at start of line
                 'OR
@@ -234,7 +233,7 @@ Module Expand
                     ExpandingFile = LineRead.Substring(LineRead.IndexOf(" ") + 1).Trim
                     If ExpandingFile Like "[.]\" Or _
                        ExpandingFile Like "[.]/" Then
-                        ExpandingFile = fs.GetParentFolderName(ParentName) + ExpandingFile.Substring(1)
+                        ExpandingFile = fs.GetParentFolderName(BackupFile) + ExpandingFile.Substring(1)
                     Else
                         'do nothing
 
@@ -263,18 +262,18 @@ Module Expand
                                 ExpandingFile = ExpandingFile + "," + T
                             End If
                         Else
-                            Dim xx As String
+                            Dim NumberText As String
                             'should be new syle with start number and end number
-                            xx = T.Substring(0, T.LastIndexOf(":")).Trim
-                            If IsNumeric(xx) Then
-                                StartNumber = xx
+                            NumberText = T.Substring(0, T.LastIndexOf(":")).Trim
+                            If IsNumeric(NumberText) Then
+                                StartNumber = NumberText
                             Else
                                 MsgBox("Unable to parse Include string " + Chr(13) + Chr(10) + LineRead)
                             End If
 
-                            xx = T.Substring(T.LastIndexOf(":") + 1).Trim
-                            If IsNumeric(xx) Then
-                                ErrorCode = xx
+                            NumberText = T.Substring(T.LastIndexOf(":") + 1).Trim
+                            If IsNumeric(NumberText) Then
+                                ErrorCode = NumberText
                             Else
                                 MsgBox("Unable to parse Include string " + Chr(13) + Chr(10) + LineRead)
                             End If
@@ -322,9 +321,9 @@ Module Expand
                         OutputStreams(StreamOutIndex).WriteLine("C ***TARP***")
                         Console.WriteLine("Expanding " + ExpandingFile + "...")
 
-                    ElseIf fs.FileExists(fs.GetParentFolderName(ParentName) + ExpandingFile) Then
+                    ElseIf fs.FileExists(fs.GetParentFolderName(BackupFile) + ExpandingFile) Then
                         StreamInIndex = StreamInIndex + 1
-                        InputStreams(StreamInIndex) = New StreamReader(fs.GetParentFolderName(ParentName) + ExpandingFile)
+                        InputStreams(StreamInIndex) = New StreamReader(fs.GetParentFolderName(BackupFile) + ExpandingFile)
 
                         OutputStreams(StreamOutIndex).WriteLine("C ***TARP***")
                         OutputStreams(StreamOutIndex).WriteLine("C ***TARP*** +----------------------------------+ Do Not Remove This Line")
@@ -335,9 +334,9 @@ Module Expand
                         OutputStreams(StreamOutIndex).WriteLine("C ***TARP***")
                         Console.WriteLine("Expanding " + ExpandingFile + "...")
 
-                    ElseIf fs.FileExists(fs.GetParentFolderName(ParentName) + "\" + ExpandingFile) Then
+                    ElseIf fs.FileExists(fs.GetParentFolderName(BackupFile) + "\" + ExpandingFile) Then
                         StreamInIndex = StreamInIndex + 1
-                        InputStreams(StreamInIndex) = New StreamReader(fs.GetParentFolderName(ParentName) + "\" + ExpandingFile)
+                        InputStreams(StreamInIndex) = New StreamReader(fs.GetParentFolderName(BackupFile) + "\" + ExpandingFile)
 
                         OutputStreams(StreamOutIndex).WriteLine("C ***TARP***")
                         OutputStreams(StreamOutIndex).WriteLine("C ***TARP*** +----------------------------------+ Do Not Remove This Line")
@@ -399,7 +398,7 @@ PROC_ERR:
                 If Not IsNothing(OutputStreams(i)) Then OutputStreams(i).Close()
             Next
 
-            fs.CopyFile(ParentName, InputFile, True)
+            fs.CopyFile(BackupFile, InputFile, True)
         End If
 
         'Original InputFile restored
