@@ -371,26 +371,26 @@ ErrorInQuickSort:
         End If
     End Function
 
-    Function BinarySearch(ByRef TestValue As Object, ByRef LookupedArray As Object, Optional ByVal CompareMethod As CompareOptions = CompareOptions.LongThenString, Optional ByRef LookupIndexFor2D As Short = -1) As Integer
+    Function BinarySearch(ByRef TestValue As Object, ByRef LookupArray As Object, Optional ByVal CompareMethod As CompareOptions = CompareOptions.LongThenString, Optional ByRef LookupIndexFor2D As Short = -1) As Integer
         Dim LookupLength, LookupOffset, ThisIndex As Integer, LogOffset As Integer, diff As Boolean
         On Error GoTo ErrorInBinarySearch
-        LookupLength = UBound(LookupedArray)
+        LookupLength = UBound(LookupArray)
         LogOffset = 1
         Do Until LookupLength < LogOffset
             LogOffset = LogOffset * 2
         Loop
-        LookupLength = UBound(LookupedArray)
+        LookupLength = UBound(LookupArray)
         ThisIndex = LogOffset / 2
         LookupOffset = LogOffset / 2
         If LookupIndexFor2D = -1 Then
-            If LookupedArray(0) = TestValue Then
+            If LookupArray(0) = TestValue Then
                 ThisIndex = 0
                 diff = True
                 BinarySearch = 0
                 Exit Function
             End If
         Else
-            If LookupedArray(0, LookupIndexFor2D) = TestValue Then
+            If LookupArray(0, LookupIndexFor2D) = TestValue Then
                 ThisIndex = 0
                 diff = True
                 BinarySearch = 0
@@ -402,13 +402,13 @@ ErrorInQuickSort:
                 If ThisIndex > LookupLength Then
                     ThisIndex = ThisIndex - (LookupOffset / 2)
                     LookupOffset = LookupOffset / 2
-                ElseIf CBool(CompareValues(LookupedArray(ThisIndex), TestValue, "<", CompareMethod)) Then
+                ElseIf CBool(CompareValues(LookupArray(ThisIndex), TestValue, "<", CompareMethod)) Then
                     ThisIndex = ThisIndex + (LookupOffset / 2)
                     LookupOffset = LookupOffset / 2
-                ElseIf CBool(CompareValues(LookupedArray(ThisIndex), TestValue, ">", CompareMethod)) Then
+                ElseIf CBool(CompareValues(LookupArray(ThisIndex), TestValue, ">", CompareMethod)) Then
                     ThisIndex = ThisIndex - (LookupOffset / 2)
                     LookupOffset = LookupOffset / 2
-                ElseIf CBool(CompareValues(LookupedArray(ThisIndex), TestValue, "=", CompareMethod)) Then
+                ElseIf CBool(CompareValues(LookupArray(ThisIndex), TestValue, "=", CompareMethod)) Then
                     BinarySearch = ThisIndex
                     Exit Function
                 Else
@@ -419,13 +419,13 @@ ErrorInQuickSort:
                 If ThisIndex > LookupLength Then
                     ThisIndex = ThisIndex - (LookupOffset / 2)
                     LookupOffset = LookupOffset / 2
-                ElseIf CBool(CompareValues(LookupedArray(ThisIndex, LookupIndexFor2D), TestValue, "<", CompareMethod)) Then
+                ElseIf CBool(CompareValues(LookupArray(ThisIndex, LookupIndexFor2D), TestValue, "<", CompareMethod)) Then
                     ThisIndex = ThisIndex + (LookupOffset / 2)
                     LookupOffset = LookupOffset / 2
-                ElseIf CBool(CompareValues(LookupedArray(ThisIndex, LookupIndexFor2D), TestValue, ">", CompareMethod)) Then
+                ElseIf CBool(CompareValues(LookupArray(ThisIndex, LookupIndexFor2D), TestValue, ">", CompareMethod)) Then
                     ThisIndex = ThisIndex - (LookupOffset / 2)
                     LookupOffset = LookupOffset / 2
-                ElseIf CBool(CompareValues(LookupedArray(ThisIndex, LookupIndexFor2D), TestValue, "=", CompareMethod)) Then
+                ElseIf CBool(CompareValues(LookupArray(ThisIndex, LookupIndexFor2D), TestValue, "=", CompareMethod)) Then
                     BinarySearch = ThisIndex
                     Exit Function
                 Else
