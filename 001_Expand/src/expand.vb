@@ -83,7 +83,7 @@ Module Expand
         End If
 
         'read parameter from commandline
-        Dim FileName As String = Command.ToString.Trim.ToUpper
+        Dim FileName As String = Command.Trim.ToUpper
         FileName = FileName.Replace(Chr(34), "")
 
         If FileName.Trim = "" Then

@@ -73,7 +73,7 @@ Module Module1
         Dim CL As String
         ' The whole argument string is upper-cased and stripped of quotes. The file path is
         ' upper-cased too, which Windows paths tolerate.
-        CL = Command().ToString.Trim.ToUpper
+        CL = Command().Trim.ToUpper
         CL = CL.Replace(Chr(34), "")
         If Not CL.Trim = "" Then
             If CL.Trim = "/?" Or CL.Trim = "-?" Or CL.Trim = "/H" Or CL.Trim = "-H" Or _

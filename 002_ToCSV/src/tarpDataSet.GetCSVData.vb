@@ -1040,7 +1040,7 @@ Partial Public Class tarpDataSet
                         If IsNothing(InputStr) Then Exit Do
                         PercentRead = PercentRead + InputStr.Length + 2
                         InputStr = InputStr.Trim
-                        If InputStr.ToString <> "" Then DoDataLine = False
+                        If InputStr <> "" Then DoDataLine = False
                     ElseIf InputStr Like "VALUES FOR ENTITY Q*" Then
                         If SearchStr = "Q[RAISE]" Then FirstTimeStepIndex = 0
                         If QEntity = "" Then
@@ -1307,7 +1307,7 @@ Partial Public Class tarpDataSet
                         CurrForm = "SS"
                         ' LoopCt 0, 1 and 2 distinguish the start of a steady solve, a converged
                         ' one and a non-converged one.
-                        LoopCt = CStr(0)
+                        LoopCt = "0"
                         NStateFlag = True
                     ElseIf InputStr Like "Begin Solution: Routine FWDBCK*" Or InputStr Like "Begin Solution: Routine FWDWRD*" Or InputStr Like "Begin Solution: Routine BCKWRD*" Then
                         SheetStructure_CheckPoint = "Found Transient Solution"
@@ -1320,14 +1320,14 @@ Partial Public Class tarpDataSet
                         If DebugDataset Then MsgBox(SheetStructure_CheckPoint)
                         OSearchDesc = CurrForm
                         CurrForm = "SS"
-                        LoopCt = CStr(1)
+                        LoopCt = "1"
                         NStateFlag = True
                     ElseIf InputStr.Trim Like "Solution has NOT converged after*" Then
                         SheetStructure_CheckPoint = "Found Steady Solution"
                         If DebugDataset Then MsgBox(SheetStructure_CheckPoint)
                         OSearchDesc = CurrForm
                         CurrForm = "SS"
-                        LoopCt = CStr(2)
+                        LoopCt = "2"
                         NStateFlag = True
                     ElseIf InputStr Like "Time =*" Then
                         SheetStructure_CheckPoint = "Found Problem Time"

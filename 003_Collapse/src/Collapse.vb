@@ -70,7 +70,7 @@ Sub Main()
         End
     End If
 
-    FileName = Command().ToString.Trim.ToUpper
+    FileName = Command().Trim.ToUpper
     FileName = FileName.Replace("""", "")
 
     If FileName.Trim = "" Then
