@@ -149,7 +149,7 @@ Module Expand
 
         'Read intput stream until Nothing encountered
         'writing contents of input stream to output stream
-        While 1
+        While True
             LineRead = InputStreams(StreamInIndex).ReadLine()
 
             ' End of an included file: write the end marker that closes the begin block written
@@ -184,7 +184,7 @@ Module Expand
                     If Not IsNothing(LineRead) Then
                         LineRead = LineRead.Substring(0, Len(LineRead) - 1) + InputStreams(StreamInIndex).ReadLine()
                     Else
-                        MsgBox("Error in Expand.Main.  Unable to process line " + Chr(13) + Chr(10) + LineRead)
+                        MsgBox("Error in Expand.Main.  Unable to process line " + vbCrLf + LineRead)
                         Stop
                     End If
                 End While
@@ -268,14 +268,14 @@ Module Expand
                             If IsNumeric(NumberText) Then
                                 StartNumber = NumberText
                             Else
-                                MsgBox("Unable to parse Include string " + Chr(13) + Chr(10) + LineRead)
+                                MsgBox("Unable to parse Include string " + vbCrLf + LineRead)
                             End If
 
                             NumberText = T.Substring(T.LastIndexOf(":") + 1).Trim
                             If IsNumeric(NumberText) Then
                                 ErrorCode = NumberText
                             Else
-                                MsgBox("Unable to parse Include string " + Chr(13) + Chr(10) + LineRead)
+                                MsgBox("Unable to parse Include string " + vbCrLf + LineRead)
                             End If
                         End If
                         ' The directive is cut back to end at the file name, so the echoed comment

@@ -592,7 +592,7 @@ FileSearchError:
         If Program = "" Or Not (FS.FileExists(Program)) Then Exit Sub
         Dim lngReturn As Integer
         cmdstring = """" & Program & """ " + Argument + " """ & Filename & """"
-        lngReturn = Shell(cmdstring, 1)
+        lngReturn = Shell(cmdstring, AppWinStyle.NormalFocus)
         Exit Sub
     End Sub
 
