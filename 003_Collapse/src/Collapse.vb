@@ -154,7 +154,7 @@ Sub Main()
                 Console.WriteLine("Collapsing Included file " & IncludeFile & "...")
                 Writer(WriteIndex).WriteLine(Line)
                 WriteIndex += 1
-                If IncludeFile Like "[a-z]:\*" Or IncludeFile Like "[A-Z]:\*" Or IncludeFile Like "[a-z]:/*" Or IncludeFile Like "[A-Z]:/*" Or IncludeFile Like "[\/]*" Then
+                If IncludeFile Like "[A-Za-z]:[\/]*" Or IncludeFile Like "[\/]*" Then
                 Else
                     IncludeFile = FSO.GetParentFolderName(InputFile) & "\" & IncludeFile
                 End If
